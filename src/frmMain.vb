@@ -131,8 +131,9 @@ Public Class frmMain
 
         Try
             If strError <> "" Then
-                'Exit if aborting for some error behavior that is unknown at this time
-                If strError.Contains("because it is being used by another process.") Then Return
+                'Drop the errors of a file that another process is using, and go on with the rest
+                strError = System.Text.RegularExpressions.Regex.Replace(strError, ".*because it is being used by another process\.\r?\n?", "")
+                If strError = "" Then Return
                 'Indicate an error condition in the user interface
                 With lblError
                     'Buid error string
@@ -226,6 +227,7 @@ Public Class frmMain
         Dim strSnapshotFilesFromDatabase As String = ""
         Dim CheckDate As Date
         Dim drSnapshot As DataRow
+        Dim strSemaphoreDirectory As String = strCurrentDirectory & strGroup & "\" 'Where this pass writes its semaphore
 
         Try
             ' Log calls Application.DoEvents, which can dispatch timer ticks. Keeping this timer
@@ -405,12 +407,12 @@ Public Class frmMain
                                                         'Check if file is for an invalid line
                                                         ExtractFilenameSuffix("tmrUpdate_Tick", strSnapshot, strTimestamp)
                                                         ' strTimestamp is reused here for the file name
-                                                        ' suffix. Files whose suffix appears in strAllLines
+                                                        ' suffix. Files whose suffix is in the list strAllLines
                                                         ' are skipped.
-                                                        If strAllLines.Contains(strTimestamp) = True Then Continue For
+                                                        If (vbTab & strAllLines).Contains(vbTab & strTimestamp & vbTab) = True Then Continue For
 
                                                         'Add/update snapshot file data in the database
-                                                        If strSnapshotFilesFromDatabase.Contains(strSnapshot) = False Then
+                                                        If (vbTab & strSnapshotFilesFromDatabase).Contains(vbTab & strSnapshot & vbTab) = False Then
                                                             'Snapshot is not in database so add it
                                                             AddSnapshotToDatabase("tmrUpdate_Tick")
                                                         Else
@@ -445,7 +447,7 @@ Public Class frmMain
 
                                                 'Check for snapshots in the database that are no longer in the file system
                                                 For Each strSnapshot In strSnapshotFilesFromDatabase.Split(vbTab)
-                                                    If strSnapshot <> "" AndAlso strSnapshotFiles.Contains(strSnapshot) = False Then
+                                                    If strSnapshot <> "" AndAlso (vbTab & strSnapshotFiles).Contains(vbTab & strSnapshot & vbTab) = False Then
                                                         'No longer in the file system so remove database file
                                                         DeleteSnapshotFromDatabase("tmrUpdate_Tick")
                                                     End If
@@ -478,6 +480,8 @@ Public Class frmMain
 
         Catch ex As Exception
             strError = "tmrUpdate_Tick: " & ex.Message & vbCrLf & strError
+            'A failed pass is no longer refreshing the database
+            DeleteFiles("tmrUpdate_Tick", strSemaphoreDirectory, "Refreshing Access database(s) NOW.txt")
         Finally
             ' 5 * 60 * 1000 = 300000 ms. This is set in Finally so that a failed pass is still
             ' retried five minutes later.
@@ -653,6 +657,7 @@ Public Class frmMain
         Dim strSQL As String = ""
         Dim strValue As String = ""
         Dim dcColumn As DataColumn
+        Dim bolNoSubSection As Boolean = False
 
         Try
             DBOne.CreateConnection("UpdateDatabaseFile", strDatabaseFile)
@@ -669,6 +674,9 @@ Public Class frmMain
                 ' every sub section is compared against the same table.
                 If s <> 0 Then strSQL = strSQL.Replace("Root", "Sub")
                 DBOne.ExecQuery("UpdateDatabaseFile", strSQL)
+                ' A database created when no sub section had fields has no SubSection table. Its
+                ' query fails, leaves DBDT without columns, and the table is created below.
+                If s <> 0 AndAlso DBOne.Exception <> "" Then bolNoSubSection = True
                 ' Leading and trailing tabs make this an exact name match, so "Temp" is not taken
                 ' as present because of "Temperature".
                 strFromFells = vbTab
@@ -702,13 +710,14 @@ Public Class frmMain
             Next
 
             If strRootSection <> "" Then
-                strSQL = "ALTER TABLE [RootSection] ADD " & strRootSection.Substring(0, strRootSection.Length - 2) & " ); "
+                strSQL = "ALTER TABLE [RootSection] ADD " & strRootSection.Substring(0, strRootSection.Length - 2) & "; "
                 DBOne.ExecQuery("UpdateDatabaseFile", strSQL)
                 If DBOne.Exception <> "" Then Throw New Exception(DBOne.Exception)
             End If
 
             If strSubSection <> "" Then
-                strSQL = "ALTER TABLE [SubSection] ADD " & strSubSection.Substring(0, strSubSection.Length - 2) & " ); "
+                strSQL = "ALTER TABLE [SubSection] ADD " & strSubSection.Substring(0, strSubSection.Length - 2) & "; "
+                If bolNoSubSection Then strSQL = "CREATE TABLE [SubSection] ( [Group] TEXT, [Job] TEXT, [Snapshot] TEXT, [Timestamp] TEXT, [Section] TEXT, " & strSubSection.Substring(0, strSubSection.Length - 2) & " ); "
                 DBOne.ExecQuery("UpdateDatabaseFile", strSQL)
                 If DBOne.Exception <> "" Then Throw New Exception(DBOne.Exception)
             End If

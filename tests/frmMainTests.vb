@@ -64,6 +64,7 @@ Public Class frmMainTests
     End Function
 
     Private Function Rows(ByVal Form As frmMain, ByVal strTable As String, ByVal strJob As String) As DataTable
+        Form.DBOne.CreateConnection("frmMainTests", strData & "\Group 1\Group 1 Access database.mdb")
         Form.DBOne.AddParam("@job", strJob)
         Form.DBOne.ExecQuery("frmMainTests", "SELECT * FROM [" & strTable & "] WHERE [Job]=@job" & If(strTable = "Jobs", ";", " ORDER BY [Snapshot];"))
         Assert.Equal("", Form.DBOne.Exception)
@@ -74,13 +75,13 @@ Public Class frmMainTests
     Private Sub WriteTrackerData()
         WriteFile("Tracker Monitor.exe")
         WriteFile("Units.txt", "Unit 1")
-        WriteFile("Lines.txt", "Unit 1" & vbTab & "Line 1" & vbTab & "Mixer")
+        WriteFile("Lines.txt", "Unit 1" & vbTab & "Unit 1 Line" & vbTab & "Mixer")
         WriteFile("Group 1\Fields.txt", "[Root]", "Count=5", "Temperature=5.2", "Operator=TEXT", "[Oven]", "Status=TEXT", "Speed=4.1")
         WriteSnapshot(strOpenJob, -1, 9, "Unit 1", "[Root]", "Count=3", "Temperature=180.5", "Operator=Ann", "[Oven]", "Status=Heating", "Speed=1.5")
         WriteSnapshot(strOpenJob, 0, 8, "Unit 1", "[Root]", "Count=1")
         WriteSnapshot(strOpenJob, 0, 9, "Unit 1", "[Root]", "Count=4", "Operator=Ann", "[Oven]", "Status=Baking", "Speed=2.5")
         WriteSnapshot(strOpenJob, 0, 10, "Unit 1", "[Root]", "Count=5", "Operator=Ann", "[Belt]", "Status=Moving", "[Oven]", "Status=Done")
-        WriteSnapshot(strOpenJob, 0, 10, "Line 1", "[Root]", "Count=9")
+        WriteSnapshot(strOpenJob, 0, 10, "Unit 1 Line", "[Root]", "Count=9")
         WriteFile("Group 1\[" & Timestamp(-1, 12) & "] Batch 8\BUILDING.txt")
         WriteSnapshot("[" & Timestamp(-1, 12) & "] Batch 8", -1, 13, "Unit 1", "[Root]", "Count=1")
         WriteSnapshot("Closed\" & strClosedJob, -3, 9, "Unit 1", "[Root]", "Count=2", "Temperature=175.25")
@@ -90,10 +91,13 @@ Public Class frmMainTests
     Public Sub LoadFindsTheDataFolderAndLogsWhatStopsIt()
         Dim Form As frmMain
 
-        'Not the install directory: the ABORT goes to the log, and a log past 5,000,000 bytes moves to LogFile2
+        'Not the install directory: the ABORT goes to the log, and a log past 5,000,000 bytes moves to LogFile2.
+        'An error of a file in use is dropped.
         File.WriteAllText(strLog, New String("x"c, 5000001))
+        strError = "frmMainTests: The process cannot access the file 'x' because it is being used by another process." & vbCrLf
         Run(strData, Function() strError = "").Close()
         Assert.Contains("ABORT: Program should only run in install directory", File.ReadAllText(strLog))
+        Assert.DoesNotContain("frmMainTests", File.ReadAllText(strLog))
         Assert.Equal(5000001, New FileInfo(strData & "\LogFile2- Automatic Access Database.txt").Length)
 
         File.WriteAllText(strData & "\Redirect.txt", strData & "\Missing" & vbCrLf)
@@ -157,6 +161,9 @@ Public Class frmMainTests
     <Fact>
     Public Sub NextPassFollowsTheFilesAndFieldsThatChanged()
         WriteTrackerData()
+        WriteSnapshot(strOpenJob, 0, 11, "Unit 10", "[Root]", "Count=7")
+        WriteSnapshot(strOpenJob, 0, 12, "Unit 2", "[Root]", "Count=8")
+        WriteFile("Group 2\Fields.txt", "[Root]", "Count=5")
         RunPass().Close()
 
         'The job is closed, today's newest snapshot is rewritten and the oldest deleted, and two fields are added
@@ -165,6 +172,11 @@ Public Class frmMainTests
         WriteSnapshot("Closed\" & strNowClosed, 0, 10, "Unit 1", "[Root]", "Count=6", "Shift=Late", "[Oven]", "Status=Cooled")
         File.SetLastWriteTime(strData & "\" & SnapshotFile("Closed\" & strNowClosed, 0, 10, "Unit 1"), Now.AddMinutes(1))
         File.Delete(strData & "\" & SnapshotFile("Closed\" & strNowClosed, 0, 8, "Unit 1"))
+        'Of two snapshots renamed, one now begins the other's old name, and one begins with it
+        File.Move(strData & "\" & SnapshotFile("Closed\" & strNowClosed, 0, 11, "Unit 10"), strData & "\" & SnapshotFile("Closed\" & strNowClosed, 0, 11, "Unit 1"))
+        File.Move(strData & "\" & SnapshotFile("Closed\" & strNowClosed, 0, 12, "Unit 2"), strData & "\" & SnapshotFile("Closed\" & strNowClosed, 0, 12, "Unit 20"))
+        'A group's first sub section fields make its SubSection table
+        WriteFile("Group 2\Fields.txt", "[Root]", "Count=5", "[Oven]", "Status=TEXT")
         WriteFile("Group 1\Fields.txt", "[Root]", "Count=5", "Temperature=5.2", "Operator=TEXT", "Humidity=5.2", "Shift=TEXT", "[Oven]", "Status=TEXT", "Speed=4.1")
         Dim Form As frmMain = RunPass()
 
@@ -172,7 +184,7 @@ Public Class frmMainTests
         Assert.Equal(Format(Today.AddHours(17), "yyyy/MM/dd HH:mm:ss.fff"), Rows(Form, "Jobs", strNowClosed).Rows(0)("StopDate"))
         Assert.Equal(0, Rows(Form, "RootSection", strOpenJob).Rows.Count + Rows(Form, "SubSection", strOpenJob).Rows.Count)
         Dim Root As DataTable = Rows(Form, "RootSection", strNowClosed)
-        Assert.Equal({Timestamp(-1, 9), Timestamp(0, 9), Timestamp(0, 10)}, Root.Rows.Cast(Of DataRow).Select(Function(Row) Row("Snapshot").ToString().Substring(0, 15)))
+        Assert.Equal({Timestamp(-1, 9) & " Unit 1", Timestamp(0, 9) & " Unit 1", Timestamp(0, 10) & " Unit 1", Timestamp(0, 11) & " Unit 1", Timestamp(0, 12) & " Unit 20"}, Root.Rows.Cast(Of DataRow).Select(Function(Row) Row("Snapshot").ToString()))
         Assert.Equal(6, CInt(Root.Rows(2)("Count")))
         Assert.Equal("Late", Root.Rows(2)("Shift"))
         Assert.Equal(DBNull.Value, Root.Rows(0)("Humidity"))

@@ -71,11 +71,11 @@ Public Class OleDbDataAdapter
 
     ''' <summary>
     ''' Jet SQL in SQLite's form: named parameters become positional "?", "DELETE * FROM" becomes
-    ''' "DELETE FROM", and "ALTER TABLE t ADD [a] LONG, [b] TEXT );" one ADD COLUMN a column.
+    ''' "DELETE FROM", and "ALTER TABLE t ADD [a] LONG, [b] TEXT;" one ADD COLUMN a column.
     ''' </summary>
     Friend Shared Function ToSqlite(ByVal strSQL As String) As String
         strSQL = Regex.Replace(strSQL, "@\w+", "?").Replace("DELETE * FROM", "DELETE FROM")
-        Dim AlterTable As Match = Regex.Match(strSQL, "^ALTER TABLE (\S+) ADD (.*)\)")
+        Dim AlterTable As Match = Regex.Match(strSQL, "^ALTER TABLE (\S+) ADD ([^)]*);")
         If AlterTable.Success Then
             strSQL = ""
             For Each Column As Match In Regex.Matches(AlterTable.Groups(2).Value, "\[[^\]]*\]\s*\w+")
