@@ -651,7 +651,7 @@ Public Class frmMain
 
     Private Function UpdateDatabaseFile(ByRef strCalledFrom As String) As Boolean
         Dim s, c As Integer
-        Dim strFromFells As String = ""
+        Dim strFieldsFromDatabase As String = ""
         Dim strFieldname As String = ""
         Dim strFieldtype As String = ""
         Dim strSQL As String = ""
@@ -679,15 +679,15 @@ Public Class frmMain
                 If s <> 0 AndAlso DBOne.Exception <> "" Then bolNoSubSection = True
                 ' Leading and trailing tabs make this an exact name match, so "Temp" is not taken
                 ' as present because of "Temperature".
-                strFromFells = vbTab
+                strFieldsFromDatabase = vbTab
                 For Each dcColumn In DBOne.DBDT.Columns
-                    strFromFells += dcColumn.Caption & vbTab
+                    strFieldsFromDatabase += dcColumn.Caption & vbTab
                 Next
                 'Loop through all fields in a section
                 For c = 0 To FieldDefs.Section(s).Fields.Length - 1
                     'Get the fieldname
                     strFieldname = FieldDefs.Section(s).Fields(c).strFieldname
-                    If Not strFromFells.Contains(vbTab & strFieldname & vbTab) Then
+                    If Not strFieldsFromDatabase.Contains(vbTab & strFieldname & vbTab) Then
                         'Get the fieldtype
                         'There is a dot included in numeric values when calling the data line program. 
                         strFieldtype = FieldDefs.Section(s).Fields(c).strFormat
