@@ -11,7 +11,7 @@ Public Class frmMain
     Dim strGroup As String = "" 'Tracker backup group
     Dim FieldDefs As mdlFieldDefinitions.structSnapshot 'Field definitions in the Fields.txt file
     Dim strJob As String = "" 'Sequence directory being processed
-    Dim strSnapshot As String = "" 'General purpose string
+    Dim strSnapshot As String = "" 'Snapshot being processed, its file name without .txt
     Dim strSnapshotFile As String = "" 'Name of snapshot file used with threads
     Dim SnapshotFile As mdlFieldDefinitions.structSnapshot 'Generic variable for accessing fields in the snapshot file
     Dim strStart As String = "" 'Job creation time extracted from the prefix of the job directory name
@@ -426,7 +426,8 @@ Public Class frmMain
                                                             If DBOne.Exception <> "" Then Throw New Exception(DBOne.Exception)
                                                             ' The stored Updated text and the file's last write
                                                             ' time use the same "yyyy/MM/dd HH:mm:ss.fff" format
-                                                            ' here, at 936 and at 998. If any one of them
+                                                            ' here, in AddSnapshotToDatabase and in
+                                                            ' UpdateSnapshotInDatabase. If any one of them
                                                             ' changes, no stored value will match and every
                                                             ' existing snapshot is rewritten on each pass.
                                                             If Not DBOne.DBDT.Rows(0).Item("Updated") = strTimestamp Then
@@ -604,7 +605,7 @@ Public Class frmMain
                     strFieldtype = FieldDefs.Section(s).Fields(c).strFormat
                     ' A numeric format without a dot becomes LONG and one with a dot becomes
                     ' DOUBLE, for example "5" gives LONG and "5.2" gives DOUBLE. Anything else
-                    ' becomes TEXT. The same rule is repeated at 765.
+                    ' becomes TEXT. The same rule is repeated in UpdateDatabaseFile.
                     If IsNumeric(strFieldtype) Then
                         If InStr(strFieldtype, ".") = 0 Then
                             strFieldtype = "LONG"
