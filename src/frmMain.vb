@@ -222,7 +222,6 @@ Public Class frmMain
     Private Sub tmrUpdate_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tmrUpdate.Tick
         Dim dteDate As Date 'Time of the snapshot being processed and time of the next update
         Dim strTimestamp As String = ""
-        Dim strSnapshots As String = ""
         Dim strSnapshotFiles As String = ""
         Dim strSnapshotFilesFromDatabase As String = ""
         Dim CheckDate As Date
@@ -582,7 +581,6 @@ Public Class frmMain
         Dim c, s As Integer
         Dim strFieldname As String = ""
         Dim strFieldtype As String = ""
-        Dim strValue As String = ""
         Dim strSQL As String
 
         Try
@@ -656,7 +654,6 @@ Public Class frmMain
         Dim strFieldname As String = ""
         Dim strFieldtype As String = ""
         Dim strSQL As String = ""
-        Dim strValue As String = ""
         Dim dcColumn As DataColumn
         Dim bolNoSubSection As Boolean = False
 
@@ -771,7 +768,6 @@ Public Class frmMain
     ''' These are separate statements. A failure part way leaves the earlier renames in place.
     ''' </summary>
     Private Function RenameJobInDatabase(ByRef strCalledFrom As String, ByVal strFromJob As String, ByVal strToJob As String) As Boolean
-        Dim strSQL As String = ""
 
         Try
             'Update Jobs table
@@ -922,8 +918,6 @@ Public Class frmMain
     Private Function UpdateSnapshotInDatabase(ByRef strCalledFrom As String) As Boolean
         Dim s, y As Integer
         Dim strSQL As String = ""
-        Dim strJoinSQL As String = ""
-        Dim strWhereSQL As String = ""
 
         Try
             'Exit sub if file length is zero
